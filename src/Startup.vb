@@ -4,7 +4,7 @@ Public Module Startup
     Public Sub Main()
         Splash = New SplashScreen
         Splash.Show()
-        Splash.Refresh()
+        Application.DoEvents()
         InitGlobalVars()
         Splash.Close()
 
