@@ -626,7 +626,7 @@ Public Module GlobalVars
         End If
         ' The current directory here is the base directory set by ChDir above, so ".\" paths are
         ' resolved against it.
-        If Left(sDocDir, 2) = ".\" Then sDocDir = Replace(sDocDir, ".", CurDir)
+        If Left(sDocDir, 2) = ".\" Then sDocDir = Replace(sDocDir, ".", CurDir, 1, 1)
         If Right(sDocDir, 1) <> "\" Then sDocDir = sDocDir & "\"
 
 
