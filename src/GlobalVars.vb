@@ -586,7 +586,7 @@ Public Module GlobalVars
         iEntryMode = DataEntryMode.MODE_PAGE
         iApplicationType = ApplicationType.NORMAL_SPC
         bAllowEngage = objConfigs.GetValue("AllowEngageMeasures", GetType(Boolean), True)
-        bSCESuper = CBool(objConfigs.GetValue("SCESuperUser", GetType(Boolean), False))
+        bSCESuper = objConfigs.GetValue("SCESuperUser", GetType(Boolean), False)
         bShowAllResults = objConfigs.GetValue("ShowAllResults", GetType(Boolean), False)
         ' This has no effect while bModifiedInit is True.
         bModified = False 'no changes yet
@@ -606,11 +606,11 @@ Public Module GlobalVars
         ' concatenation.
         If Right(sBaseDir, 1) <> "\" Then sBaseDir = sBaseDir & "\"
 
-        ' CShort keeps the year as a number, so this gives Template2010\ under the base directory.
-        sTemplateDir = sBaseDir & "Template" & CShort(c_SPC_YEAR) & "\"
-        sManualDir = sBaseDir & "Manual" & CShort(c_SPC_YEAR) & "\"
+        ' This gives Template2010\ under the base directory.
+        sTemplateDir = sBaseDir & "Template" & c_SPC_YEAR & "\"
+        sManualDir = sBaseDir & "Manual" & c_SPC_YEAR & "\"
         sEngangeDir = sBaseDir & "Engage_SPC"
-        sReportDir = sBaseDir & "Reports" & CShort(c_SPC_YEAR) & "\"
+        sReportDir = sBaseDir & "Reports" & c_SPC_YEAR & "\"
 
         'Get the document path
         sDocDir = Trim(objConfigs.GetValue("DocumentDirectory", GetType(String), "default"))
@@ -619,9 +619,9 @@ Public Module GlobalVars
         If sDocDir = "" OrElse sDocDir.ToLower = "default" Then
             sDocDir = SpecialFolders.GetFolderPath(SpecialFolders.SpecialFolderEx.CommonDocuments)
             If Right(sDocDir, 1) <> "\" Then
-                sDocDir = sDocDir & "\SPC\SPC" & CShort(c_SPC_YEAR) & "\"
+                sDocDir = sDocDir & "\SPC\SPC" & c_SPC_YEAR & "\"
             Else
-                sDocDir = sDocDir & "SPC\SPC" & CShort(c_SPC_YEAR) & "\"
+                sDocDir = sDocDir & "SPC\SPC" & c_SPC_YEAR & "\"
             End If
         End If
         ' The current directory here is the base directory set by ChDir above, so ".\" paths are
