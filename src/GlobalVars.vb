@@ -677,10 +677,9 @@ Public Module GlobalVars
 
         If bCopyBlankDB Then
             ' SPC-1259 Create a new project file and assign it a new Instance Id
-            Dim NewGUID = System.Guid.NewGuid()
             ' The InstanceId is written only for a newly copied file, so each new file gets its
             ' own identifier.
-            SetStringField("Message", "Messages", "Code='InstanceId'", NewGUID.ToString, Final2010)
+            SetStringField("Message", "Messages", "Code='InstanceId'", System.Guid.NewGuid().ToString, Final2010)
             CreateESCProject()
         Else
             Dim BlankDatabase As New Connection
@@ -821,7 +820,6 @@ Public Module GlobalVars
     Public Sub UpdateMessages(ByRef SrcConn As Connection, ByRef DestConn As Connection)
         On Error Resume Next 'So we don't crash if there's an error
         Dim sSQL As String
-        Dim col As String
 
         ' Only destination rows with ID up to 4 are removed first. Rows above 4 stay and are
         ' handled by ImpCopyTable for each ID taken from the source.
@@ -837,11 +835,7 @@ Public Module GlobalVars
 
         Do Until rs.EOF
             'Get ID field
-            col = "Messages"
-            Dim fld As Field = rs.Fields("ID")
-            Dim iId As Integer = fld.Value
-            Import.ImpCopyTable(col, iId, SrcConn, DestConn, 0, False, "", "ID", False)
-            fld.Value = iId
+            Import.ImpCopyTable("Messages", rs.Fields("ID").Value, SrcConn, DestConn, 0, False, "", "ID", False)
             rs.MoveNext()
         Loop
         rs.Close()
@@ -901,7 +895,6 @@ Public Module GlobalVars
         Dim myBinaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         ' Only the placement structures may be created from stored data.
         myBinaryFormatter.Binder = New PlacementBinder()
-        Dim myEnc As New System.Text.ASCIIEncoding()
         Dim myWriter As System.IO.BinaryWriter = New System.IO.BinaryWriter(myStream)
 
         Dim o As Object = Nothing
@@ -924,7 +917,6 @@ Public Module GlobalVars
         ' Set up serialization
         Dim myStream As New System.IO.MemoryStream
         Dim mySoapFormatter As New System.Runtime.Serialization.Formatters.Soap.SoapFormatter
-        Dim myEnc As New System.Text.ASCIIEncoding()
         Dim myWriter As System.IO.TextWriter = New System.IO.StreamWriter(myStream)
 
         Dim o As Object = Nothing
