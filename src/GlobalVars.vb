@@ -477,7 +477,7 @@ Public Module GlobalVars
 
     'New types added for Engage
     Public Structure LightingInfo
-        Public MeasureType_Renamed As Short
+        Public MeasureType As Short
         Public ControlType As Short
         Public AreaDesc As String
         Public UsageGroup As String
@@ -800,11 +800,11 @@ Public Module GlobalVars
             sMsg = sMsg & vbCrLf & vbCrLf & Err.Description
             MsgBox(sMsg, MsgBoxStyle.Critical)
         Else
-            Dim iMajorBlank As Short = 0
-            Dim iMinorBlank As Short = 0
-            Dim iBuildBlank As Short = 0
+            Dim iMajorFinal As Short = 0
+            Dim iMinorFinal As Short = 0
+            Dim iBuildFinal As Short = 0
 
-            GetDBVersion(Final2010, iMajorBlank, iMinorBlank, iBuildBlank)
+            GetDBVersion(Final2010, iMajorFinal, iMinorFinal, iBuildFinal)
             ' Table structures are brought up to the blank's layout before message rows are
             ' copied, so the copied rows meet the new columns.
             ADOXWrapper.UpdateTables(Final2010, a_BlankDB)
